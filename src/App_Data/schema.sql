@@ -1,0 +1,3 @@
+CREATE TABLE Users (LoginName TEXT PRIMARY KEY, UserID TEXT NOT NULL, UniqueIdentifierID INTEGER NOT NULL);
+CREATE TABLE Redemptions (SubmissionID INTEGER PRIMARY KEY, UserID TEXT NOT NULL, MichBrandID INTEGER, Indicator INTEGER NOT NULL, RedemptionDate TEXT, Status TEXT);
+CREATE TABLE Profiles (UserName TEXT, Name TEXT, Value TEXT, PRIMARY KEY (UserName, Name));
