@@ -252,7 +252,7 @@ Partial Class mobile_CydeTec_rewardstatus
         End If
     End Sub
 
-    Protected Sub gvDashboard_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles gvRedemptions.RowDataBound
+    Protected Sub gvRedemptions_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles gvRedemptions.RowDataBound
         'do not make this datarowstate specific, otherwise the rows collapse
 
         If e.Row.RowType = System.Web.UI.WebControls.DataControlRowType.DataRow Then
