@@ -81,7 +81,7 @@ Public Class RewardStatusTests
     End Sub
 
     <Fact>
-    Public Sub J1_ShowsClaimsByIndicatorWithFormattedDates()
+    Public Sub ShowsClaimsByIndicatorWithFormattedDates()
         Dim html = Page(SignIn(5, "1, 0, '', 'In progress'", "2, 1, '2026-11-02', 'Approved'", "3, 2, '1900-01-01', 'Paid'", "2, 1, 'soon', 'Approved'"))
         Assert.Contains("CydeTec Rewards - Dashboard", html)
         Dim rows = html.Split("<tr class=")
@@ -99,12 +99,12 @@ Public Class RewardStatusTests
     End Sub
 
     <Fact>
-    Public Sub J2_NotSignedInGoesToLogin()
+    Public Sub NotSignedInGoesToLogin()
         AssertRedirect(New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False}).GetAsync("http://127.0.0.1:8181/rewardstatus.aspx").Result, "/mobile/cydetec/Login.aspx")
     End Sub
 
     <Fact>
-    Public Sub J3_UnknownOrBarredUserIsSignedOutAndMinusOneLoads()
+    Public Sub UnknownOrBarredUserIsSignedOutAndMinusOneLoads()
         For Each client In {SignIn(Nothing), SignIn(-2)}
             AssertRedirect(client.GetAsync("rewardstatus.aspx").Result, "/mobile/cydetec/Login.aspx?typ=001")
             AssertRedirect(client.GetAsync("rewardstatus.aspx").Result, "/mobile/cydetec/Login.aspx")
@@ -113,7 +113,7 @@ Public Class RewardStatusTests
     End Sub
 
     <Fact>
-    Public Sub J4_NewClaimZeroesProfileAndGoesToStep1()
+    Public Sub NewClaimZeroesProfileAndGoesToStep1()
         For Each click In {New String() {"__EVENTTARGET", "lbtnNewRedemption"}, New String() {"ibtnNewRedemption.x", "1", "ibtnNewRedemption.y", "1"}}
             Dim client = SignIn(5)
             Sql($"INSERT INTO Profiles VALUES ('{_name}', 'CartID', 7), ('{_name}', 'SubmissionID', 8)")
@@ -134,17 +134,17 @@ Public Class RewardStatusTests
     End Sub
 
     <Fact>
-    Public Sub J5_EditSavesCartIDAndGoesToTheBrandsStep1()
+    Public Sub EditSavesCartIDAndGoesToTheBrandsStep1()
         AssertRowCommand("lbtnEdit", "CartID={0} SubmissionID=0", "/mobile/obsalia/Step1.aspx", "/mobile/CydeTec/Step1.aspx", "/mobile/Dalvevio/Step1.aspx", "/mobile/cydetec/Step1.aspx")
     End Sub
 
     <Fact>
-    Public Sub J6_ViewReceiptSavesSubmissionIDAndGoesToTheBrandsReceipt()
+    Public Sub ViewReceiptSavesSubmissionIDAndGoesToTheBrandsReceipt()
         AssertRowCommand("lbtnViewReceipt", "CartID=0 SubmissionID={0}", "/mobile/obsalia/User/onlinereceipt.aspx?token=1", "/mobile/CydeTec/User/onlinereceipt.aspx?token=1", "/mobile/Dalvevio/User/onlinereceipt.aspx?token=1", "/mobile/Obsalia/User/onlinereceipt.aspx?token=1")
     End Sub
 
     <Fact>
-    Public Sub J7_DeleteAsksFirstAndOnlyOKDeletes()
+    Public Sub DeleteAsksFirstAndOnlyOKDeletes()
         Dim client = SignIn(5, "1, 0, '', ''")
         Dim html = Page(client)
         For Each answer In {"myModalPopup$btnCancel", "myModalPopup$btnOK"}
@@ -159,7 +159,7 @@ Public Class RewardStatusTests
     End Sub
 
     <Fact>
-    Public Sub J8_PagerShowsTheNextPage()
+    Public Sub PagerShowsTheNextPage()
         Dim client = SignIn(5, Enumerable.Range(1, 6).Select(Function(i) $"1, 1, '', 'claim {i}'").ToArray())
         Dim html = Body(PostBack(client, Page(client), "__EVENTTARGET", "gvRedemptions", "__EVENTARGUMENT", "Page$2"))
         Assert.Contains("claim 6", html)
@@ -168,7 +168,7 @@ Public Class RewardStatusTests
     End Sub
 
     <Fact>
-    Public Sub J9_ActivateGoesToTheCardSite()
+    Public Sub ActivateGoesToTheCardSite()
         Dim client = SignIn(5)
         For Each click In {New String() {"__EVENTTARGET", "lbtnActivate"}, New String() {"ibtnActivate.x", "1", "ibtnActivate.y", "1"}}
             AssertRedirect(PostBack(client, Page(client), click), "https://www.consumercardaccess.com/main/tirereward/Home")
@@ -176,7 +176,7 @@ Public Class RewardStatusTests
     End Sub
 
     <Fact>
-    Public Sub J10_SignOutClearsTheCookie()
+    Public Sub SignOutClearsTheCookie()
         Dim client = SignIn(5)
         AssertRedirect(PostBack(client, Page(client), "btnBack", "Sign out"), "/mobile/cydetec/login.aspx")
         AssertRedirect(client.GetAsync("rewardstatus.aspx").Result, "/mobile/cydetec/Login.aspx")
